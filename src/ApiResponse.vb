@@ -5,3 +5,13 @@ Class ApiResponse(Of T)
     Inherits ApiResponsedetails
     Property Response As T
 End Class
+
+Class ApiResponsedetails
+    Property Success As Boolean
+    Property [Error] As ApiError
+    Property Exception As Exception
+End Class
+
+Class ApiError
+    Property Message As String
+End Class

@@ -26,6 +26,7 @@ Class PaddleApi
         Try
             Dim jsonData As String
             AddHandler pwc.UploadValuesCompleted, Sub(o As Object, e As Net.UploadValuesCompletedEventArgs)
+                                                      If e.Error IsNot Nothing Then value.Exception = e.Error : continuation(value) : Return
                                                       jsonData = e?.Result?.AsString()
                                                       If endpoint = "tools/list" Then
                                                           ProcessAnalyticsResponse(Of T)(jsonData, continuation)
@@ -62,6 +63,7 @@ Class PaddleApi
         Try
             Dim jsonData As String
             AddHandler pwc.DownloadStringCompleted, Sub(o As Object, e As Net.DownloadStringCompletedEventArgs)
+                                                        If e.Error IsNot Nothing Then value.Exception = e.Error : continuation(value) : Return
                                                         jsonData = e?.Result
                                                         ProcessCheckoutApiResponse(Of T)(jsonData, continuation)
                                                     End Sub
