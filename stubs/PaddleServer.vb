@@ -29,20 +29,20 @@ Public Module PaddleServer
 
     Private Sub Answer(context As HttpListenerContext)
         Dim path = context.Request.Url.AbsolutePath
-        Dim query = Web.HttpUtility.ParseQueryString(context.Request.Url.Query)
+        Dim query = Values(context.Request.Url.Query.TrimStart("?"c))
         Dim answer As Object = Nothing
         If path = "/3.2/tools/list" Then
             answer = New With {.success = True}
         ElseIf path.StartsWith("/3.2/") Then
-            Dim form = Web.HttpUtility.ParseQueryString(New IO.StreamReader(context.Request.InputStream).ReadToEnd())
+            Dim id = Values(New IO.StreamReader(context.Request.InputStream).ReadToEnd()).FirstOrDefault(Function(v) v.Key = "product_id").Value
             Dim product As Object = Nothing
-            If Catalogue.TryGetValue(If(form("product_id"), ""), product) Then
+            If Catalogue.TryGetValue(If(id, ""), product) Then
                 answer = New With {.success = True, .response = product}
             Else
-                answer = New With {.success = False, .error = New With {.message = $"No product with id '{form("product_id")}'"}}
+                answer = New With {.success = False, .error = New With {.message = $"No product with id '{id}'"}}
             End If
         ElseIf path.StartsWith("/api/2.0/") Then
-            answer = New With {.success = True, .response = query.AllKeys.ToDictionary(Function(k) k, Function(k) query(k))}
+            answer = New With {.success = True, .response = query}
         ElseIf path = "/api/1.0/order" Then
             answer = New With {.checkout_id = query("checkout_id"), .state = "unpaid"}
         Else
@@ -52,4 +52,10 @@ Public Module PaddleServer
             writer.Write(JsonConvert.SerializeObject(answer))
         End Using
     End Sub
+
+    ' The names and values of a query or a posted form.
+    Private Function Values(encoded As String) As Dictionary(Of String, String)
+        Return encoded.Split({"&"c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(pair) pair.Split({"="c}, 2)).
+            ToDictionary(Function(pair) WebUtility.UrlDecode(pair(0)), Function(pair) WebUtility.UrlDecode(pair.ElementAtOrDefault(1)))
+    End Function
 End Module
