@@ -2,11 +2,11 @@ Option Explicit On
 Imports Newtonsoft.Json.Linq
 
 Class ApiResponse(Of T)
-    Inherits ApiResponsedetails
+    Inherits ApiResponseDetails
     Property Response As T
 End Class
 
-Class ApiResponsedetails
+Class ApiResponseDetails
     Property Success As Boolean
     Property [Error] As ApiError
     Property Exception As Exception
