@@ -22,7 +22,7 @@ Class PaddleApi
         If apiParams IsNot Nothing Then apiParams.Add("uuid", Form1.DI.GetDeviceIdentifier())
         If apiParams IsNot Nothing Then apiParams.Add("requesting_sdk_version", System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString())
 
-        Dim s = "https://v3.paddleapi.com/3.2/" & endpoint
+        Dim url = "https://v3.paddleapi.com/3.2/" & endpoint
         Try
             Dim jsonData As String
             AddHandler pwc.UploadValuesCompleted, Sub(o As Object, e As Net.UploadValuesCompletedEventArgs)
@@ -34,7 +34,7 @@ Class PaddleApi
                                                           ProcessApiResponse(Of T)(jsonData, continuation)
                                                       End If
                                                   End Sub
-            pwc.UploadValuesAsync(New Uri(s), "POST", apiParams, continuation)
+            pwc.UploadValuesAsync(New Uri(url), "POST", apiParams, continuation)
         Catch exception As PaddleException
             Throw
         Catch wex As Net.WebException
@@ -55,9 +55,9 @@ Class PaddleApi
             .Success = False
         }
 
-        Dim s = "https://checkout.paddle.com/api/2.0/" & endpoint
+        Dim url = "https://checkout.paddle.com/api/2.0/" & endpoint
         If apiParams.Count > 0 Then
-            s &= "?" & String.Join("&", apiParams.AllKeys.Select(Function(a) a & "=" & UrlEncode(apiParams(a))).ToArray)
+            url &= "?" & String.Join("&", apiParams.AllKeys.Select(Function(a) a & "=" & UrlEncode(apiParams(a))).ToArray)
         End If
 
         Try
@@ -67,7 +67,7 @@ Class PaddleApi
                                                         jsonData = e?.Result
                                                         ProcessCheckoutApiResponse(Of T)(jsonData, continuation)
                                                     End Sub
-            pwc.DownloadStringAsync(New Uri(s), Nothing)
+            pwc.DownloadStringAsync(New Uri(url), Nothing)
         Catch exception As PaddleException
             Throw
         Catch wex As Net.WebException
