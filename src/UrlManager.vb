@@ -23,14 +23,14 @@ Class UrlManager
 
     Private Sub New()
 
-        Dim isDev As String = CStr(False)
-        Dim isStaging As String = CStr(False)
+        Dim isDev As Boolean = False
+        Dim isStaging As Boolean = False
 
-        If Boolean.Parse(isDev) Then
+        If isDev Then
             CHECKOUT_COMPLETE_POLL_URL = String.Format("{0}{1}", DEV_CHECKOUT_COMPLETE_POLL_URL, CHECKOUT_COMPLETE_PARAMS)
             INITIAL_PAGE_URL = String.Format("{0}{1}", DEV_INITIAL_PAGE_URL, INITIAL_PAGE_PARAMS)
             SIMPLE_CHECKOUT_URL = String.Format("{0}{1}", DEV_SIMPLE_CHECKOUT_URL, SIMPLE_CHECKOUT_PARAMS)
-        ElseIf Boolean.Parse(isStaging) Then
+        ElseIf isStaging Then
             CHECKOUT_COMPLETE_POLL_URL = String.Format("{0}{1}", STAGING_CHECKOUT_COMPLETE_POLL_URL, CHECKOUT_COMPLETE_PARAMS)
             INITIAL_PAGE_URL = String.Format("{0}{1}", STAGING_INITIAL_PAGE_URL, INITIAL_PAGE_PARAMS)
             SIMPLE_CHECKOUT_URL = String.Format("{0}{1}", STAGING_SIMPLE_CHECKOUT_URL, SIMPLE_CHECKOUT_PARAMS)
