@@ -1,5 +1,5 @@
-' One test a job of the program, run against the stand-in of stubs/ on a loopback port.
-Public Class JobTests
+' Tests of the program, run against the stand-in of stubs/ on a loopback port.
+Public Class PaddleSdkTests
 
     Shared Sub New()
         Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
